@@ -583,7 +583,7 @@ Public Class frmFindAll
                 For i = 0 To lstFound.Items.Count - 1
                     sAddress = CStr(lstFound.Items(i))
                     rng = Addin.ExcelApp.Range(sAddress)
-                    rng.Interior.Color = ColorDialog1.Color
+                    rng.Interior.Color = ColorTranslator.ToOle(ColorDialog1.Color)
 
                     ' The color is read back from Excel so that tblData holds Excel's own number
                     ' for it.
