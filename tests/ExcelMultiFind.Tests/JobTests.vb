@@ -56,26 +56,19 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub LicenceCancelOffersToBuyAndClosesTheWindow()
+    <Theory, InlineData(False, Evaluation), InlineData(True, "Evaluation [Install, Cancel]")>
+    Public Sub LicenceCancelOffersToBuyAndClosesTheWindowAndAnEndedTrialOffersNoEvaluate(ByVal ended As Boolean, ByVal dialog As String)
         Using s As New Session()
+            If ended Then
+                Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(RegistryEvaluationMonitor.KeyPath & "valmetro_XLFind_1")
+                    key.SetValue("FirstUse", Date.Today.AddDays(-EvaluationDialog.TrialDays).ToString("yyyy-MM-dd"))
+                End Using
+            End If
             s.Answer("Cancel")
             s.Answer("No")
             Assert.Null(s.ClickRibbon())
+            Assert.Equal(dialog, s.Dialogs(0))
             Assert.StartsWith("If you wish to continue using", s.Dialogs(1))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ExpiredTrialOffersNoEvaluate()
-        Using s As New Session()
-            Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(RegistryEvaluationMonitor.KeyPath & "valmetro_XLFind_1")
-                key.SetValue("FirstUse", Date.Today.AddDays(-EvaluationDialog.TrialDays).ToString("yyyy-MM-dd"))
-            End Using
-            s.Answer("Cancel")
-            s.Answer("No")
-            Assert.Null(s.ClickRibbon())
-            Assert.Equal("Evaluation [Install, Cancel]", s.Dialogs(0))
         End Using
     End Sub
 
