@@ -20,12 +20,11 @@ Namespace Infralution.Licensing.Forms
     End Class
 
     Public Class AuthenticatedLicenseProvider
-        Private ReadOnly _parameters As String
         Private ReadOnly _licenseFile As String
         Private _license As AuthenticatedLicense
 
+        ''' <summary>The parameters are encrypted licence data; the stand-in keeps nothing of them.</summary>
         Public Sub New(ByVal parameters As String, ByVal licenseFile As String)
-            _parameters = parameters
             _licenseFile = licenseFile
         End Sub
 
