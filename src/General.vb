@@ -70,7 +70,8 @@ Module General
                 cmd.ExecuteNonQuery()
             End Using
         Catch ex As Exception
-            MsgBox("Error executing SQL " & ex.Message)
+            ' The caller reports the failure and stops, rather than going on as if the write was made.
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -113,6 +114,7 @@ Module General
             Catch ex As Exception
                 MsgBox("Cannot read install file path: " & ex.ToString())
             End Try
+            regKey.Close()
         Else
             MsgBox("Registry key does not exist")
         End If

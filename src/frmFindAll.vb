@@ -40,6 +40,7 @@ Public Class frmFindAll
             sSQL = "Delete * FROM tblItems "
             oCmd = New System.Data.OleDb.OleDbCommand(sSQL, Conn)
             ExecuteSQL(oCmd)
+            Conn.Close()
 
             'Get selected range from excel:
             '--------------------------------
@@ -57,9 +58,8 @@ Public Class frmFindAll
             For Each sMyCell In myRange
                 Mycell = CType(sMyCell, Excel.Range)
                 sTemp = Trim(CStr(Mycell.Value))
-                ' Empty cells are skipped. Because the value is compared with Nothing, a cell
-                ' holding 0 or an empty string also counts as equal and is skipped.
-                If Mycell.Value <> Nothing Then ListA.Add(sTemp)   'Load any string
+                ' Empty cells and empty strings are skipped; a cell holding 0 is kept.
+                If CStr(Mycell.Value) <> "" Then ListA.Add(sTemp)   'Load any string
             Next
 
             ' Duplicates are removed according to the case setting. Without case sensitivity the
@@ -322,6 +322,8 @@ Public Class frmFindAll
                     oRange = CStr(oRder.Item("txtRange"))
 
                 End While
+                oRder.Close()
+                oConn.Close()
 
                 Dim blnLoad As Boolean = True
 
@@ -445,19 +447,22 @@ Public Class frmFindAll
                         lstFound.Items.Add(sAddress)
                     End If
                 End While
+                oRder.Close()
+                oConn.Close()
 
             Catch ex As OleDb.OleDbException
 
                 MsgBox("Error adding records: " & ex.Message)
 
+            Finally
+                ' The timer stops however the search ends, also on Cancel and on errors.
+                myCTimer.Enabled = False
             End Try
 
             'Alert user if no record are found....
             If lstFound.Items.Count = 0 Then
                 MsgBox("No records found... Make sure range is Selected or use 'Search Sheet'", MsgBoxStyle.Exclamation)
             End If
-
-            myCTimer.Enabled = False
 
         Catch ex As Exception
             MsgBox("Error Finding matching items: " & ex.Message)
@@ -484,12 +489,14 @@ Public Class frmFindAll
             Dim sSQL As String = "Delete * FROM tblData "
             oCmd = New System.Data.OleDb.OleDbCommand(sSQL, Conn)
             ExecuteSQL(oCmd)
+            If Not Conn Is Nothing Then Conn.Close()
 
             'Open connection and delete previous results from tblAddress
             Conn = OpenConnection()
             sSQL = "Delete * FROM tblAddress "
             oCmd = New System.Data.OleDb.OleDbCommand(sSQL, Conn)
             ExecuteSQL(oCmd)
+            If Not Conn Is Nothing Then Conn.Close()
 
         Catch ex As Exception
             MsgBox("Error clearing old data: " & ex.Message)
@@ -569,6 +576,8 @@ Public Class frmFindAll
             While oRder.Read()
                 sSheet = CStr(oRder.Item("txtSheet"))
             End While
+            oRder.Close()
+            Conn.Close()
 
             ' Addresses in lstFound carry no sheet name and are resolved against the active sheet.
             ' Coloring is refused unless the active sheet is the one stored in tblAddress, or when
@@ -641,6 +650,8 @@ Public Class frmFindAll
             While oRder.Read()
                 sSheet = CStr(oRder.Item("txtSheet"))
             End While
+            oRder.Close()
+            oConn.Close()
             'If they don't match then exit this procedure.
             If sSheet <> CStr(ActSheet.Name) Then Exit Sub
 
@@ -675,6 +686,8 @@ Public Class frmFindAll
                     myRange.Interior.Color = MyColor
                 End If
             End While
+            oRder.Close()
+            oConn.Close()
 
             cmdColor.BackColor = Color.Transparent
 
@@ -899,6 +912,8 @@ Public Class frmFindAll
                 sAddress = oRder.Item("txtAddress")
                 lstFound.Items.Add(sAddress)
             End While
+            oRder.Close()
+            Conn.Close()
 
         Catch ex As Exception
             MsgBox("Search Error..." & ex.Message)

@@ -1,7 +1,7 @@
 ' Stand-in for System.Data.OleDb with the Jet provider, which is Windows-only: it hands the same calls
 ' on to SQLite through Mono.Data.Sqlite. The database file is made from src/dbSearch.sql. It gives SQL
 ' Jet's StrComp and rewrites only the Jet syntax that SQLite lacks ("Delete * FROM"). A reader is read
-' whole when it is made, so the readers that callers never close hold no lock on the file.
+' whole when it is made, so it holds no lock on the file.
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
@@ -56,6 +56,10 @@ Namespace System.Data.OleDb
             If Not IO.File.Exists(_dataSource) Then Throw New OleDbException("Could not find file '" & _dataSource & "'.")
             Sqlite = New SqliteConnection(New SqliteConnectionStringBuilder With {.DataSource = _dataSource}.ConnectionString)
             Sqlite.Open()
+        End Sub
+
+        Public Sub Close()
+            If Sqlite IsNot Nothing Then Sqlite.Close()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -129,6 +133,11 @@ Namespace System.Data.OleDb
             _row += 1
             Return _row < _rows.Count
         End Function
+
+        ''' <summary>The rows were read whole when the reader was made; closing lets them go.</summary>
+        Public Sub Close()
+            _rows.Clear()
+        End Sub
 
         Default Public ReadOnly Property Item(ByVal name As String) As Object
             Get
