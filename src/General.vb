@@ -12,7 +12,7 @@ Imports System.Diagnostics
 
 Module General
     Public lTimer As Long
-    Private strConn As String
+    Private strDbFile As String
 
     ''' <summary>
     ''' Returns the browser Process when the user chooses Yes, otherwise Nothing.
@@ -36,14 +36,14 @@ Module General
     'DATABASE FUNCTIONS
     Public Function OpenConnection() As OleDbConnection
         Try
-            ' GetConnectionString also sets strConn, so it must run before the permission below is
+            ' GetConnectionString also sets strDbFile, so it must run before the permission below is
             ' built from that path.
             Dim OleDbConn As OleDbConnection = New OleDbConnection(GetConnectionString)
 
             ' Demands read and write on the database file itself; a failed demand lands in the
             ' catch and returns Nothing.
             Dim permission As New System.Security.Permissions.FileIOPermission(System.Security.Permissions.FileIOPermissionAccess.Read _
-                                                                               Or System.Security.Permissions.FileIOPermissionAccess.Write, strConn)
+                                                                               Or System.Security.Permissions.FileIOPermissionAccess.Write, strDbFile)
             permission.Demand()
             OleDbConn.Open()
             OpenConnection = OleDbConn
@@ -91,8 +91,8 @@ Module General
             builder("Provider") = "Microsoft.Jet.OLEDB.4.0"
             ' The install path must end with a backslash, because the file name is appended
             ' directly.
-            strConn = GetInstallPath() & "dbSearch" & ".mdb"
-            builder("Data Source") = strConn
+            strDbFile = GetInstallPath() & "dbSearch" & ".mdb"
+            builder("Data Source") = strDbFile
             builder("Persist Security Info") = False
         Catch ex As Exception
             MsgBox("Error creating database connection string " & ex.Message)

@@ -275,10 +275,10 @@ Public Class frmFindAll
                 End If
             ElseIf oRng.Cells.Count = 1 Then
                 'Make sure user hasn't selected single empty cell
-                Dim oRngA As Excel.Worksheet = Addin.ExcelApp.ActiveSheet
+                Dim ActSheet As Excel.Worksheet = Addin.ExcelApp.ActiveSheet
                 ' A single selected cell means the whole used range of the active sheet is
                 ' searched instead.
-                oRng = oRngA.UsedRange.SpecialCells(Excel.XlCellType.xlCellTypeVisible)
+                oRng = ActSheet.UsedRange.SpecialCells(Excel.XlCellType.xlCellTypeVisible)
             End If
 
             sMyCell = Nothing
@@ -299,11 +299,11 @@ Public Class frmFindAll
 
             Try
 
-                Dim oSheetName As Excel.Worksheet = Addin.ExcelApp.ActiveSheet
+                Dim ActSheet As Excel.Worksheet = Addin.ExcelApp.ActiveSheet
                 Dim oShtName As String = ""
                 Dim oRange As String = ""
                 sRange = oRng.Address
-                sSheet = oSheetName.Name
+                sSheet = ActSheet.Name
 
                 'Clear found items ....
                 lstFound.Items.Clear()
@@ -434,11 +434,11 @@ Public Class frmFindAll
 
                 While oRder.Read()
                     If blnFuzzy Then
-                        Dim str As String = CStr((oRder.Item("txtItems")))
-                        Dim str1 As String = CStr((oRder.Item("STRNG")))
+                        Dim sSearchItem As String = CStr((oRder.Item("txtItems")))
+                        Dim sFound As String = CStr((oRder.Item("STRNG")))
                         ' InStr with CompareMethod.Text tests, ignoring case, whether STRNG occurs
                         ' in txtItems.
-                        If InStr(str, str1, CompareMethod.Text) > 0 Then
+                        If InStr(sSearchItem, sFound, CompareMethod.Text) > 0 Then
                             sAddress = CStr((oRder.Item("txtAddress")))
                             lstFound.Items.Add(sAddress)
                         End If
