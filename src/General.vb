@@ -91,7 +91,7 @@ Module General
             builder("Provider") = "Microsoft.Jet.OLEDB.4.0"
             ' The install path must end with a backslash, because the file name is appended
             ' directly.
-            strDbFile = GetInstallPath() & "dbSearch" & ".mdb"
+            strDbFile = GetInstallPath() & "dbSearch.mdb"
             builder("Data Source") = strDbFile
             builder("Persist Security Info") = False
         Catch ex As Exception

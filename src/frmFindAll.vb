@@ -434,16 +434,16 @@ Public Class frmFindAll
 
                 While oRder.Read()
                     If blnFuzzy Then
-                        Dim sSearchItem As String = CStr((oRder.Item("txtItems")))
-                        Dim sFound As String = CStr((oRder.Item("STRNG")))
+                        Dim sSearchItem As String = CStr(oRder.Item("txtItems"))
+                        Dim sFound As String = CStr(oRder.Item("STRNG"))
                         ' InStr with CompareMethod.Text tests, ignoring case, whether STRNG occurs
                         ' in txtItems.
                         If InStr(sSearchItem, sFound, CompareMethod.Text) > 0 Then
-                            sAddress = CStr((oRder.Item("txtAddress")))
+                            sAddress = CStr(oRder.Item("txtAddress"))
                             lstFound.Items.Add(sAddress)
                         End If
                     ElseIf Not blnFuzzy Then
-                        sAddress = CStr((oRder.Item("txtAddress")))
+                        sAddress = CStr(oRder.Item("txtAddress"))
                         lstFound.Items.Add(sAddress)
                     End If
                 End While
@@ -582,7 +582,7 @@ Public Class frmFindAll
             ' Addresses in lstFound carry no sheet name and are resolved against the active sheet.
             ' Coloring is refused unless the active sheet is the one stored in tblAddress, or when
             ' nothing is stored.
-            If sSheet <> CStr(ActSheet.Name) Or sSheet = "" Then Exit Sub
+            If sSheet <> ActSheet.Name Or sSheet = "" Then Exit Sub
 
             DialogResult = ColorDialog1.ShowDialog
             If DialogResult = Windows.Forms.DialogResult.OK Then
@@ -653,7 +653,7 @@ Public Class frmFindAll
             oRder.Close()
             oConn.Close()
             'If they don't match then exit this procedure.
-            If sSheet <> CStr(ActSheet.Name) Then Exit Sub
+            If sSheet <> ActSheet.Name Then Exit Sub
 
             ' The checkboxes as they are now pick the query, so they must match the settings used
             ' when coloring. Changing them between Color and Undo restores a different set of
