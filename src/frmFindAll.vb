@@ -13,7 +13,6 @@ Public Class frmFindAll
 
 #Region "Private member declarations"
 
-    Private lColor() As Long
     Private toolTip1 As New System.Windows.Forms.ToolTip
 
 #End Region
@@ -26,7 +25,6 @@ Public Class frmFindAll
         Try
 
             Dim oCmd As System.Data.OleDb.OleDbCommand = Nothing
-            Dim oRder As System.Data.OleDb.OleDbDataReader = Nothing
             Dim Conn As System.Data.OleDb.OleDbConnection = Nothing
             Dim sSQL As String
 
@@ -235,7 +233,6 @@ Public Class frmFindAll
         Dim oCell As Excel.Range = Nothing
         Dim lCount As Long = 0
         Dim iCount As Integer = 1
-        Dim blnCase As Boolean = False
         Dim blnFuzzy As Boolean = False
 
         Try
@@ -481,7 +478,6 @@ Public Class frmFindAll
         Try
 
             Dim oCmd As System.Data.OleDb.OleDbCommand = Nothing
-            Dim oRder As System.Data.OleDb.OleDbDataReader = Nothing
             Dim Conn As System.Data.OleDb.OleDbConnection = Nothing
 
             'Open connection and delete previous results from tblData
@@ -705,9 +701,6 @@ Public Class frmFindAll
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
 
         Try
-
-            Dim oCmd As System.Data.OleDb.OleDbCommand = Nothing
-            Dim Conn As System.Data.OleDb.OleDbConnection = Nothing
 
             'Clear lists when hidden
             lstFound.Items.Clear()
