@@ -227,7 +227,7 @@ Public Class frmFindAll
 
         Dim oCmd As System.Data.OleDb.OleDbCommand = Nothing
         Dim oConn As System.Data.OleDb.OleDbConnection = Nothing
-        Dim oRder As System.Data.OleDb.OleDbDataReader = Nothing
+        Dim oReader As System.Data.OleDb.OleDbDataReader = Nothing
         Dim sSQL As String
         Dim sAddress As String
         Dim oCell As Excel.Range = Nothing
@@ -309,17 +309,17 @@ Public Class frmFindAll
 
                 oConn = OpenConnection()
                 If oConn Is Nothing Then Exit Sub
-                oRder = OpenReader(sSQL, oConn)
+                oReader = OpenReader(sSQL, oConn)
 
                 ' Only the last row read is kept. The Yes branch clears tblAddress before
                 ' inserting, which keeps the table at one stored range.
-                While oRder.Read()
+                While oReader.Read()
 
-                    oShtName = CStr(oRder.Item("txtSheet"))
-                    oRange = CStr(oRder.Item("txtRange"))
+                    oShtName = CStr(oReader.Item("txtSheet"))
+                    oRange = CStr(oReader.Item("txtRange"))
 
                 End While
-                oRder.Close()
+                oReader.Close()
                 oConn.Close()
 
                 Dim blnLoad As Boolean = True
@@ -413,38 +413,38 @@ Public Class frmFindAll
                 If btnCase.Checked = False And btnMatch.Checked = False Then
                     'Both options unchecked...Regular Search
                     sSQL = "SELECT txtAddress FROM qryFound" 'default
-                    oRder = OpenReader(sSQL, oConn)
+                    oReader = OpenReader(sSQL, oConn)
                 ElseIf btnCase.Checked = True And btnMatch.Checked = False Then
                     'Case sensitive checked
                     sSQL = "SELECT txtAddress FROM qryFound_CS"
-                    oRder = OpenReader(sSQL, oConn)
+                    oReader = OpenReader(sSQL, oConn)
                 ElseIf btnCase.Checked = False And btnMatch.Checked = True Then
                     'Fuzzy search checked
                     sSQL = "SELECT txtAddress FROM qryFound_Fuzzy"
-                    oRder = OpenReader(sSQL, oConn)
+                    oReader = OpenReader(sSQL, oConn)
                 ElseIf btnCase.Checked = True And btnMatch.Checked = True Then
                     'Both checked
                     sSQL = "SELECT txtAddress, txtItems, STRNG FROM qryFound_Fuzzy_CS WHERE ((StrComp([txtItems],[STRNG],0)= 0 ))"
                     blnFuzzy = True
-                    oRder = OpenReader(sSQL, oConn)
+                    oReader = OpenReader(sSQL, oConn)
                 End If
 
-                While oRder.Read()
+                While oReader.Read()
                     If blnFuzzy Then
-                        Dim sSearchItem As String = CStr(oRder.Item("txtItems"))
-                        Dim sFound As String = CStr(oRder.Item("STRNG"))
+                        Dim sSearchItem As String = CStr(oReader.Item("txtItems"))
+                        Dim sFound As String = CStr(oReader.Item("STRNG"))
                         ' InStr with CompareMethod.Text tests, ignoring case, whether STRNG occurs
                         ' in txtItems.
                         If InStr(sSearchItem, sFound, CompareMethod.Text) > 0 Then
-                            sAddress = CStr(oRder.Item("txtAddress"))
+                            sAddress = CStr(oReader.Item("txtAddress"))
                             lstFound.Items.Add(sAddress)
                         End If
                     ElseIf Not blnFuzzy Then
-                        sAddress = CStr(oRder.Item("txtAddress"))
+                        sAddress = CStr(oReader.Item("txtAddress"))
                         lstFound.Items.Add(sAddress)
                     End If
                 End While
-                oRder.Close()
+                oReader.Close()
                 oConn.Close()
 
             Catch ex As OleDb.OleDbException
@@ -554,7 +554,7 @@ Public Class frmFindAll
                 Exit Sub
             End If
 
-            Dim oRder As System.Data.OleDb.OleDbDataReader = Nothing
+            Dim oReader As System.Data.OleDb.OleDbDataReader = Nothing
             Dim Conn As System.Data.OleDb.OleDbConnection = Nothing
 
             Dim Addin As AddinModule = AddinModule.CurrentInstance
@@ -567,12 +567,12 @@ Public Class frmFindAll
 
             Conn = OpenConnection()
             If Conn Is Nothing Then Exit Sub
-            oRder = OpenReader(sSQL, Conn)
+            oReader = OpenReader(sSQL, Conn)
 
-            While oRder.Read()
-                sSheet = CStr(oRder.Item("txtSheet"))
+            While oReader.Read()
+                sSheet = CStr(oReader.Item("txtSheet"))
             End While
-            oRder.Close()
+            oReader.Close()
             Conn.Close()
 
             ' Addresses in lstFound carry no sheet name and are resolved against the active sheet.
@@ -632,7 +632,7 @@ Public Class frmFindAll
             Dim ActSheet As Excel.Worksheet = Addin.ExcelApp.ActiveSheet
             Dim myRange As Excel.Range
 
-            Dim oRder As System.Data.OleDb.OleDbDataReader = Nothing
+            Dim oReader As System.Data.OleDb.OleDbDataReader = Nothing
             Dim oConn As System.Data.OleDb.OleDbConnection = Nothing
 
             'Get Sheetname from tblAddress:
@@ -641,12 +641,12 @@ Public Class frmFindAll
 
             oConn = OpenConnection()
             If oConn Is Nothing Then Exit Sub
-            oRder = OpenReader(sSQL, oConn)
+            oReader = OpenReader(sSQL, oConn)
 
-            While oRder.Read()
-                sSheet = CStr(oRder.Item("txtSheet"))
+            While oReader.Read()
+                sSheet = CStr(oReader.Item("txtSheet"))
             End While
-            oRder.Close()
+            oReader.Close()
             oConn.Close()
             'If they don't match then exit this procedure.
             If sSheet <> ActSheet.Name Then Exit Sub
@@ -666,12 +666,12 @@ Public Class frmFindAll
 
             oConn = OpenConnection()
             If oConn Is Nothing Then Exit Sub
-            oRder = OpenReader(sSQL, oConn)
-            While oRder.Read()
+            oReader = OpenReader(sSQL, oConn)
+            While oReader.Read()
 
-                sAddress = CStr(oRder.Item("txtAddress"))
-                MyColor = CLng(oRder.Item("lngColorOriginal"))
-                MyIndex = CLng(oRder.Item("lngColorIndex"))
+                sAddress = CStr(oReader.Item("txtAddress"))
+                MyColor = CLng(oReader.Item("lngColorOriginal"))
+                MyIndex = CLng(oReader.Item("lngColorIndex"))
                 myRange = Addin.ExcelApp.Range(sAddress)
                 ' -4142 is Excel's xlColorIndexNone, meaning the cell had no fill when it was
                 ' loaded. Setting ColorIndex back to none removes the fill, while writing
@@ -682,7 +682,7 @@ Public Class frmFindAll
                     myRange.Interior.Color = MyColor
                 End If
             End While
-            oRder.Close()
+            oReader.Close()
             oConn.Close()
 
             cmdColor.BackColor = Color.Transparent
@@ -857,7 +857,7 @@ Public Class frmFindAll
     ''' </summary>
     Private Sub lstItems_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstItems.Click
 
-        Dim oRder As System.Data.OleDb.OleDbDataReader
+        Dim oReader As System.Data.OleDb.OleDbDataReader
         Dim Conn As System.Data.OleDb.OleDbConnection
         Dim sAddress As Object
         Dim sSelItem As String
@@ -867,7 +867,7 @@ Public Class frmFindAll
             If lstItems.Items.Count = 0 Then Exit Sub
 
             'Get selected item from lstitems and search for matching ranges
-            oRder = Nothing
+            oReader = Nothing
             Conn = Nothing
             If lstItems.SelectedIndex = -1 Then
                 'Nothing selected..just exit...
@@ -886,26 +886,26 @@ Public Class frmFindAll
             If Not btnCase.Checked And Not btnMatch.Checked Then
                 'Both options unchecked...Regular Search
                 SQLA = "SELECT txtAddress FROM qryFound WHERE txtItem='" + sSelItem + "'" + "ORDER BY qryFound.txtAddress"
-                oRder = OpenReader(SQLA, Conn)
+                oReader = OpenReader(SQLA, Conn)
             ElseIf btnCase.Checked And Not btnMatch.Checked Then
                 'Case sensitive checked
                 SQLB = "SELECT txtAddress FROM qryFound_CS WHERE ((StrComp('" & sSelItem & "',[txtItems],0)= 0 ))" & "ORDER BY qryFound_CS.txtAddress "
-                oRder = OpenReader(SQLB, Conn)
+                oReader = OpenReader(SQLB, Conn)
             ElseIf Not btnCase.Checked And btnMatch.Checked Then
                 'Fuzzy search checked
                 SQLC = "SELECT txtAddress FROM qryFound_Fuzzy WHERE ((StrComp('" & sSelItem & "',[txtItems],0)= 0 ))" & "ORDER BY qryFound_Fuzzy.txtAddress "
-                oRder = OpenReader(SQLC, Conn)
+                oReader = OpenReader(SQLC, Conn)
             ElseIf btnCase.Checked And btnMatch.Checked Then
                 'Both checked
                 SQLD = "SELECT qryFound_Fuzzy_CS.STRNG, qryFound_Fuzzy_CS.txtAddress FROM qryFound_Fuzzy_CS WHERE ((StrComp('" & sSelItem & "',[STRNG],0)= 0 ))" & "ORDER BY qryFound_Fuzzy_CS.txtAddress "
-                oRder = OpenReader(SQLD, Conn)
+                oReader = OpenReader(SQLD, Conn)
             End If
 
-            While oRder.Read()
-                sAddress = oRder.Item("txtAddress")
+            While oReader.Read()
+                sAddress = oReader.Item("txtAddress")
                 lstFound.Items.Add(sAddress)
             End While
-            oRder.Close()
+            oReader.Close()
             Conn.Close()
 
         Catch ex As Exception
